@@ -12,6 +12,6 @@ INSERT INTO msgmf (msgno, msg) VALUES
  (29, 'ＰＤＦ書出しを開始します。'),
  (90, '画面定義ファイルが読めません。終了します。');
 
-INSERT INTO systmmf (kaisya, sirlock, hasu, sidengyo) VALUES (1, 0, 0, 0);
+INSERT INTO systmmf (kaisya, sirlock, hasu, sidengyo) VALUES (1, 20261130, 0, 0);
 
 INSERT INTO tantomf (kaisya, cd, name, password, level) VALUES (1, 1, '担当者１', 0, 9);

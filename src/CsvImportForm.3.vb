@@ -279,7 +279,7 @@ Partial Public Class CsvImportForm
                     lblOKNG_Co.Text = Format(gintOKNG_Co, "#0")
                     NgCountLabel.Text = Format(gintNG_Co, "#0")
                     Fkey(1) = True
-                    Fkey(3) = False
+                    Fkey(3) = True
                     ' Error output keys (F5 to F8) make sense only when warning or bad rows exist.
                     If (gintOKNG_Co + gintNG_Co) = 0 Then
                         Fkey(5) = False

@@ -574,16 +574,19 @@ PROCESS_EXIT:
                 Else
                     Call FncFncCSV_Data_Set(intLine, 90, "1")
                     Call FncFncCSV_Data_Set(intLine, 91, Trim_ColumnName1 & "(B)")
+                    FncCSV_Data_Check_Main = False
                 End If
             Else
 
                 Call FncFncCSV_Data_Set(intLine, 90, "1")
                 Call FncFncCSV_Data_Set(intLine, 91, Trim_ColumnName1 & "(Z)")
+                FncCSV_Data_Check_Main = False
             End If
         Else
 
             Call FncFncCSV_Data_Set(intLine, 90, "1")
             Call FncFncCSV_Data_Set(intLine, 91, Trim_ColumnName1 & "(N)")
+            FncCSV_Data_Check_Main = False
         End If
 
     End Function

@@ -765,9 +765,9 @@ Partial Public Class CsvImportForm
             CntFP.cntsubFP_Disp(6)
         Next
 
-        ' Flushes a slip that no GYO 999 line or key change closed. After a full For loop intLine
+        ' Unless a slip failed, flushes the slip that no GYO 999 line or key change closed. After a full For loop intLine
         ' is intMAX + 1, so intLine - 1 is the last line.
-        If gintWriteLine > 0 Then
+        If Fnc実行処理_Main And gintWriteLine > 0 Then
             subSITZT_Set(intLine - 1)
             Fnc実行処理_Main = FncSITZ_Write()
             SubData_New()
@@ -795,7 +795,6 @@ Partial Public Class CsvImportForm
                 gobjCommDB.psbログ出力("実行処理を終了しました。")
             Else
                 gobjCommDB.psbログ出力("実行処理を終了しました。")
-                Me.Close()
             End If
         Else
             If gblnAutoRun = False Then
@@ -803,7 +802,6 @@ Partial Public Class CsvImportForm
                 gobjCommDB.psbログ出力("実行中にエラーが発生しました。")
             Else
                 gobjCommDB.psbログ出力("実行中にエラーが発生しました。")
-                Me.Close()
             End If
         End If
 
@@ -846,7 +844,7 @@ Partial Public Class CsvImportForm
                 SubData_New()
                 SubSITZM_Syori(intLine)
             Else
-                If intLine > 1 Then
+                If gintWriteLine > 0 Then
                     If gintData_SDATE <> gintBack_SDATE Or gintData_TENPO <> gintBack_TENPO Or gintData_KUBN <> gintBack_KUBN Or gintData_SIIRE <> gintBack_SIIRE Or gintData_DENP <> gintBack_DENP Then
                         subSITZT_Set(intLine)
                         FncWrite_Item_main = FncSITZ_Write()
