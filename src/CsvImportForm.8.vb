@@ -907,6 +907,7 @@ Partial Public Class CsvImportForm
         gudtT.decTUKEIN = 0
         gudtT.decSZEI_TAISYO_D = 0
         gudtT.decSZEI_TAISYO_U = 0
+        gudtT.decSZEI_TAISYO_SD = 0
         gudtT.decUZEI_TAISYO_D = 0
         gudtT.decUZEI_TAISYO_U = 0
         gudtT.decHZEI_TAISYO_D = 0

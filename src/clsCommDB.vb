@@ -152,7 +152,8 @@ Namespace clsCommDB
                     dlgOpen.Title = mstrCSV_Read_Title
                     dlgOpen.InitialDirectory = mstrCSV_Read_Path
                     dlgOpen.FileName = mstrCSV_Read_File_Name
-                    dlgOpen.Filter = "CSVファイル(" & mstrCSV_Raed_Name & ")|" & mstrCSV_Raed_Name & "|すべてのファイル(*.*)|*.*"
+                    ' 大文字・小文字を区別するファイルシステムでも両方を一覧する。
+                    dlgOpen.Filter = "CSVファイル(" & mstrCSV_Raed_Name & ")|" & mstrCSV_Raed_Name & ";" & LCase(mstrCSV_Raed_Name) & "|すべてのファイル(*.*)|*.*"
                     If dlgOpen.ShowDialog() <> DialogResult.OK Then
                         mintCSV_Read_Status = 1
                     ElseIf Not File.Exists(dlgOpen.FileName) Then

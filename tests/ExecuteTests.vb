@@ -18,6 +18,7 @@ Public Class ExecuteTests
                 "2,20261211,,5002,1,1,4901234567894,,1,2,150,100,200,1,0,0,0" & vbLf, AddressOf ReadTests.NoRawCost)
         RunUnattended()
         Assert.Equal("5001:2:400:440,5002:1:200:220", Scalar("SELECT string_agg(denp || ':' || (SELECT count(*) FROM sitzm m WHERE m.seq = t.seq AND m.s_date = t.s_date AND m.tenpo = t.tenpo) || ':' || tdkei::int || ':' || tdkeis::int, ',' ORDER BY denp) FROM sitzt t"))
+        Assert.Equal("400,200", Scalar("SELECT string_agg(szei_taisyo_sd::int::text, ',' ORDER BY denp) FROM sitzt").ToString())
         Assert.Equal("1,2", Scalar("SELECT string_agg(gyo::text, ',' ORDER BY gyo) FROM sitzm WHERE s_date = 20261210"))
         Dim ok = File.ReadAllLines(OkFile)
         Assert.Equal(3, ok.Length)

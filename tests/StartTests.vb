@@ -11,7 +11,13 @@ Public Class StartTests
         ResetData()
         Sql("INSERT INTO snamemf VALUES (1, 999, 70, '固定仕入先', 20, 0)")
         Prepare(Nothing)
+        Dim oldOk = Path.Combine(Work, "OK", "OK_File_" & Format(Now.AddDays(-31), "yyyyMMdd") & ".csv")
+        Dim newOk = Path.Combine(Work, "OK", "OK_File_" & Format(Now.AddDays(-29), "yyyyMMdd") & ".csv")
+        File.WriteAllText(oldOk, "")
+        File.WriteAllText(newOk, "")
         Dim form = Start()
+        Assert.False(File.Exists(oldOk))
+        Assert.True(File.Exists(newOk))
         Assert.Equal(New String() {"仕入ＣＳＶ取込処理", "H0391MH", "1", "1", "担当者１"},
                      {form.CntHP.mcntHP_NAME(0), form.CntHP.mcntHP_NAME(1), form.CntHP.mcntHP_NAME(4), form.CntHP.mcntHP_NAME(8), form.CntHP.mcntHP_NAME(9)})
         Assert.Equal("仕入先20", form.lblSiireNM.Text)
