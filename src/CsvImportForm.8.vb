@@ -765,8 +765,8 @@ Partial Public Class CsvImportForm
             CntFP.cntsubFP_Disp(6)
         Next
 
-        ' Unless a slip failed, flushes the slip that no GYO 999 line or key change closed. After a full For loop intLine
-        ' is intMAX + 1, so intLine - 1 is the last line.
+        ' Unless a slip failed, flushes the slip that no GYO 999 line or key change closed. After a
+        ' full For loop intLine is intMAX + 1, so intLine - 1 is the last line.
         If Fnc実行処理_Main And gintWriteLine > 0 Then
             subSITZT_Set(intLine - 1)
             Fnc実行処理_Main = FncSITZ_Write()
