@@ -7,8 +7,8 @@ Imports GrapeCity.ActiveReports.Viewer.Win
 ''' <summary>
 ''' エラーリスト（F5 表示、F6 印刷、F7 PDF）。gintPrintType で動きが変わる。
 '''   1: ビューアーに表示する（利用者が閉じる）
-'''   2: gstrPrinterNm（空なら既定のプリンター）へ印刷して閉じる
-'''   3: gobjCommDB.mstrCSV_Write_File_Name へ PDF を書いて閉じる
+'''   2: gstrPrinterNm（空なら既定のプリンター）へ印刷する（画面は作らない）
+'''   3: gobjCommDB.mstrCSV_Write_File_Name へ PDF を書く（画面は作らない）
 ''' 明細は gudtSITZM のエラー行（mintERR &lt;&gt; 0）で、F8（fncCSV_Write_Item）と同じ行・項目。
 ''' </summary>
 Public Class mFrmRptPrint
@@ -27,7 +27,24 @@ Public Class mFrmRptPrint
         Me.Controls.Add(vwrReport)
     End Sub
 
+    ''' <summary>
+    ''' 印刷（2）と PDF（3）は画面を作らずに出力する。表示（1）だけ画面として開く。
+    ''' 開いてすぐ閉じる画面があると、Mono ではそのあと本体フォームにキーが届かなくなる。
+    ''' </summary>
+    Public Shadows Function ShowDialog() As DialogResult
+        If gintPrintType = 2 OrElse gintPrintType = 3 Then
+            sub帳票出力()
+            Return DialogResult.OK
+        End If
+        Return MyBase.ShowDialog()
+    End Function
+
     Private Sub mFrmRptPrint_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        sub帳票出力()
+    End Sub
+
+    ''' <summary>gintPrintType に従って帳票を表示・印刷・PDF 出力する。</summary>
+    Private Sub sub帳票出力()
         Me.Text = gHeaderTitle & " エラーリスト（" & gstrPGMID & "）"
         Try
             mrptH0391MH = New rptH0391MH
@@ -47,8 +64,6 @@ Public Class mFrmRptPrint
             gobjCommDB.psbログ出力ERR_LOG(gstrPGMID, "エラーリスト出力エラー", ex)
             MsgBox("エラーリストを出力できませんでした。" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
-        ' 印刷・PDF は画面を残さない。
-        If gintPrintType = 2 OrElse gintPrintType = 3 Then Me.Close()
     End Sub
 
     ''' <summary>gudtSITZM(1..) のうち mintERR &lt;&gt; 0 の行を、F8 の CSV と同じ項目で表にする。</summary>
