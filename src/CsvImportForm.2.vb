@@ -226,7 +226,7 @@ Partial Public Class CsvImportForm
 			.mudtSNAME(0).mlngSUB = 302
 			If .fncその他名_get = True Then
                 mintDKEI_Hasu = Convert.ToInt32(.mudtSNAME(0).mdecVALUE1)
-				mintUKEI_Hasu = Convert.ToInt32(.mudtSNAME(0).mdecVALUE1)
+				mintUKEI_Hasu = Convert.ToInt32(.mudtSNAME(0).mdecVALUE2)
             End If
 		End With
 

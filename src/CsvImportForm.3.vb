@@ -214,6 +214,19 @@ Partial Public Class CsvImportForm
             Case 1
                 Me.Close()
             Case 3
+                ' Discarding a read releases the files it holds, so that F10 can read them again.
+                If gblnRead_File_Lock = True Then
+                    Fs_READ.Close()
+                    gblnRead_File_Lock = False
+                End If
+                If gblnOK_File_Lock = True Then
+                    Fs_OK.Close()
+                    gblnOK_File_Lock = False
+                End If
+                If gblnNG_File_Lock = True Then
+                    Fs_NG.Close()
+                    gblnNG_File_Lock = False
+                End If
                 Call sub画面初期化()
             Case 5
                 CntFP.mcntFPstrMsg = ""

@@ -219,6 +219,7 @@ Partial Public Class CsvImportForm
         If FncFile_Check() = True Then
             '読込ファイルクローズ
             Fs_READ.Close()
+            gblnRead_File_Lock = False
 
             If Fnc入力禁止日チェック処理() = False Then
                 strMessage = gintLockDate
@@ -521,6 +522,10 @@ PROCESS_EXIT:
         ' Only error-free rows get the lookups and count as OK. mintERR 1 counts in gintOKNG_Co,
         ' and any other nonzero value counts in gintNG_Co.
         If gudtSITZM(intLine).mintERR = 0 Then
+            ' subSyohn_Data_Set may set flags 62 and 63 for this line; the definition's values are
+            ' put back once subDKINUKIN_SYORI has read them.
+            Dim intFlag62 As Integer = gudt項目Data(62).intFlag
+            Dim intFlag63 As Integer = gudt項目Data(63).intFlag
             Call subSyohn_Data_GET(intLine)
             ' The department lookup runs only when mintTAXKUBN is 9.
             If gudtSITZM(intLine).mintTAXKUBN = 9 Then
@@ -528,6 +533,8 @@ PROCESS_EXIT:
             End If
             Call subSIIRE_Data_GET(intLine)
             Call subDKINUKIN_SYORI(intLine)
+            gudt項目Data(62).intFlag = intFlag62
+            gudt項目Data(63).intFlag = intFlag63
             gintOK_Co = gintOK_Co + 1
         ElseIf (gudtSITZM(intLine).mintERR = 1) Then
             gintOKNG_Co = gintOKNG_Co + 1

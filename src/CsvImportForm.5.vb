@@ -320,7 +320,7 @@ Partial Public Class CsvImportForm
                 Case 62      '62:部内消化_%
                     .mdecBUDUMI_P = CDec(Trim(strData))
                 Case 63      '63:部内消化_額
-                    .mdecBUDUMI_KIN = CInt(Trim(strData))
+                    .mdecBUDUMI_KIN = CDec(Trim(strData))
                 Case 64      '64:S店入
                     .mdecSDKIN = CDec(Trim(strData))
                 Case 65      '65:S店入(S)

@@ -380,9 +380,7 @@ Partial Public Class CsvImportForm
                     End If
                     mintUKINFLG = 1
                 ElseIf mintUKINSFLG = 1 Then
-                    If gobjSiire.mudtSIIRE(0).mintSOUGAKU = 0 Then
-                        .mdecUKIN = FncTAX_Comp(.mdecUKINS, False, .mintBUMON, .mintTAXKUBN, .mintSDATE)
-                    End If
+                    .mdecUKIN = FncTAX_Comp(.mdecUKINS, False, .mintBUMON, .mintTAXKUBN, .mintSDATE)
                     mintUKINFLG = 1
                 End If
             End If

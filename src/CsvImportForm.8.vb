@@ -314,8 +314,8 @@ Partial Public Class CsvImportForm
             End If
             If gudt項目Data(62).intFlag = 0 Then
                 .mdecBUDUMI_P = gobjSyohn.mudtSYOHN(0).mdecBUDUMI_P
-                ' Flags 62 and 63 are set to 1 after the first fill. Later lines in the same run
-                ' no longer take these values from the product master.
+                ' Flags 62 and 63 are set to 1 so that subDKINUKIN_SYORI derives this line's fee
+                ' amounts. The read puts the definition's flags back after the line.
                 gudt項目Data(62).intFlag = 1
             End If
             If gudt項目Data(63).intFlag = 0 Then

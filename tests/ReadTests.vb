@@ -131,12 +131,30 @@ Public Class PriceTests
     Public Sub RawCostPriceSetsTheCostPriceWithTheProductsFees()
         ResetData()
         Sql("UPDATE syohnmf SET budumi_p = 5, budumi_kin = 3")
-        Dim lines = ReadLines("1,20261210,,5001,1,1,4901234567894,100,1,3,150,100,300,1,0,0,0" & vbLf,
+        Dim lines = ReadLines("1,20261210,,5001,1,1,4901234567894,100,1,3,150,100,300,1,0,0,0" & vbLf &
+                              "1,20261210,,5001,2,1,4901234567894,100,1,3,150,100,300,1,0,0,0" & vbLf,
                               Function(d)
                                   d.Xml素原価 = "Dummy,素原価税抜,0001,008,0000,0001,0000,0010,0,"
                                   Return d
                               End Function)
         Assert.Equal(New Decimal() {108, 118.8D, 110, 5, 15}, {lines(1).mdecDKIN, lines(1).mdecDKINS, lines(1).mdecSDKINS, lines(1).mdecBUDUMI_PKIN, lines(1).mdecBUDUMI_PKEI})
+        ' Every line takes the fees from the product, and the definition keeps its flags.
+        Assert.Equal(New Decimal() {108, 5, 3, 0, 0}, {lines(2).mdecDKIN, lines(2).mdecBUDUMI_PKIN, lines(2).mdecBUDUMI_KIN, gudt項目Data(62).intFlag, gudt項目Data(63).intFlag})
+    End Sub
+
+    <Fact>
+    Public Sub SellingTotalIsRoundedByTheSecondRoundingValueFromThePriceWithTax()
+        ResetData()
+        Sql("INSERT INTO snamemf VALUES (1, 999, 302, '', 0, 1)")
+        Dim lines = ReadLines("1,20261210,20,5001,1,1,4901234567894,,1,3,100,100,300,1,0,0,0" & vbLf,
+                              Function(d)
+                                  d.Xml仕入先 = "Dummy,仕入先,0001,003,00001,001,0001,0006,1,"
+                                  d.Xml売価 = "Dummy,売価税抜,0000,000,00000,001,0000,0010,0,"
+                                  d.Xml売価S = "Dummy,売価税込,0001,011,00000,001,0000,0010,0,"
+                                  Return d
+                              End Function)
+        ' 100 with 10 % tax is 90.91 without it; three of them, 272.73, are cut to 272.
+        Assert.Equal(New Decimal() {90.91D, 100, 272}, {lines(1).mdecUKIN, lines(1).mdecUKINN, lines(1).mdecUKEI})
     End Sub
 
     <Fact>

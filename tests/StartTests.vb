@@ -45,6 +45,11 @@ Public Class StartTests
         Application.DoEvents()
         Assert.Equal("", form.OkCountLabel.Text)
         Assert.True(form.CntFP.mcntFPintF_FUNC(10))
+        ' The reset lets go of the file, so it reads again.
+        Dim answers = Answer(Sub(f) f.Close())
+        Press(form, 10)
+        answers.Stop()
+        Assert.Equal("1", form.OkCountLabel.Text)
         Press(form, 1)
     End Sub
 
