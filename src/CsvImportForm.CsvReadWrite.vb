@@ -92,7 +92,7 @@ Partial Public Class CsvImportForm
 
 #Region "ＣＳＶ書き出し関連 ｜ＣＳＶ項目タイトル記入 "
     Private Function fncCSV_Write_Title() As Boolean
-        Dim IntRtn As Boolean
+        Dim blnRtn As Boolean
         Dim strCSVData As String
         Dim objCommDB As clsCommDB.mclsCommDB
         Dim i As Integer
@@ -111,8 +111,8 @@ Partial Public Class CsvImportForm
 
         End With
 
-        IntRtn = gobjCommDB.pfcCSV_Write_Item(gstrPGMID, True, strCSVData)
-        If IntRtn = True Then
+        blnRtn = gobjCommDB.pfcCSV_Write_Item(gstrPGMID, True, strCSVData)
+        If blnRtn = True Then
             fncCSV_Write_Title = True
         Else 'ERROR
             objCommDB = gobjCommDB
@@ -128,7 +128,7 @@ Partial Public Class CsvImportForm
     Private Function fncCSV_Write_Item() As Boolean
         Dim strCSVData As String
         Dim i As Integer
-        Dim intFlag As Boolean
+        Dim blnRtn As Boolean
 
         i = 0
         fncCSV_Write_Item = True
@@ -155,10 +155,10 @@ Partial Public Class CsvImportForm
                         strCSVData = strCSVData & "処理エラー" & ","
                     End If
                     strCSVData = strCSVData + .mstrErr & ","
-                    intFlag = FncCSV_Write(strCSVData)
+                    blnRtn = FncCSV_Write(strCSVData)
                     ' Writing stops at the first failed write; FncCSV_Write has already shown the
                     ' message.
-                    If intFlag = False Then
+                    If blnRtn = False Then
                         fncCSV_Write_Item = False
                         Exit Function
                     End If
@@ -179,11 +179,11 @@ Partial Public Class CsvImportForm
 #Region "ＣＳＶデータ書き込み入処理 "
     Private Function FncCSV_Write(ByVal strData As String) As Boolean
         Dim objCommDB As clsCommDB.mclsCommDB
-        Dim IntRtn As Boolean
+        Dim blnRtn As Boolean
 
         FncCSV_Write = True
-        IntRtn = gobjCommDB.pfcCSV_Write_Item(gstrPGMID, True, strData)
-        If IntRtn = True Then
+        blnRtn = gobjCommDB.pfcCSV_Write_Item(gstrPGMID, True, strData)
+        If blnRtn = True Then
         Else 'ERROR
             objCommDB = gobjCommDB
             If objCommDB.FncGET_MSG(20, 20) = True Then MsgBox(objCommDB.mstrMsg_1)
@@ -202,7 +202,7 @@ Partial Public Class CsvImportForm
         Dim blnRtn2 As Boolean = True
         Dim strMessage As String
         Dim strMessage1 As String
-        Dim daday As Date
+        Dim dtmLockDate As Date
         CntFP.mcntFPstrMsg = "ＣＳＶファイル読込処理中です。"
         CntFP.cntsubFP_Disp(5)
         CntFP.Refresh()
@@ -227,8 +227,8 @@ Partial Public Class CsvImportForm
                 ' Substring throw. The day after it is shown because that is the first date the
                 ' lock-date check accepts.
                 strMessage1 = strMessage.Substring(0, 4) & "/" & strMessage.Substring(4, 2) & "/" & strMessage.Substring(6, 2)
-                daday = CDate(strMessage1)
-                strMessage = daday.AddDays(1)
+                dtmLockDate = CDate(strMessage1)
+                strMessage = dtmLockDate.AddDays(1)
                 strMessage1 = "仕入ロック日 " & strMessage & " ～ " & Format(gintLockDateEnd, "0000/00/00") & " 以外のデータが含まれています。取り込みできません。"
 
                 MessageBox.Show(strMessage1, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -479,8 +479,8 @@ PROCESS_EXIT:
         ' A row with fewer fields than gintMax_SITZMcolam is not field-checked. It gets "9" in
         ' item 92 and its field count, e.g. "全体長(5)", in item 91.
         If aryCsvLine.Length < gintMax_SITZMcolam Then
-            Call FncFncCSV_Data_Set(intLine, 92, "9")
-            Call FncFncCSV_Data_Set(intLine, 91, "全体長(" & aryCsvLine.Length & ")")
+            Call FncCSV_Data_Set(intLine, 92, "9")
+            Call FncCSV_Data_Set(intLine, 91, "全体長(" & aryCsvLine.Length & ")")
             FncCSV_Data_処理 = False
         Else
             gudtSITZM(intLine).mintSIIRE = gintKoteiSiire
@@ -513,8 +513,8 @@ PROCESS_EXIT:
                 ' has the form mintSIIRE:[mintDENP-mintGYO](GYO), e.g. "120:[4501-3](GYO)".
                 If FncGyo_Check_Main(.mintSIIRE, .mintDENP, .mintGYO) = False Then
                     '値が取得できない場合False返し（既に箇所を書き込み済み）
-                    Call FncFncCSV_Data_Set(intLine, 92, "9")
-                    Call FncFncCSV_Data_Set(intLine, 91, Format(.mintSIIRE, "0") & ":[" & Format(.mintDENP, "0") & "-" & Format(.mintGYO, "0") & "](GYO)")
+                    Call FncCSV_Data_Set(intLine, 92, "9")
+                    Call FncCSV_Data_Set(intLine, 91, Format(.mintSIIRE, "0") & ":[" & Format(.mintDENP, "0") & "-" & Format(.mintGYO, "0") & "](GYO)")
                 End If
             End If
         End With
@@ -548,17 +548,17 @@ PROCESS_EXIT:
 
         FncCSV_Data_Check_Main = True
 
-        Dim Trim_ColumnName1 As String = Trim(gudt項目Data(intXml).strName)
-        Dim iNumeric1 As Integer = gudt項目Data(intXml).intNumeric
-        Dim iZero1 As Integer = gudt項目Data(intXml).intZero
-        Dim iByte1 As Integer = gudt項目Data(intXml).intByte
+        Dim strName As String = Trim(gudt項目Data(intXml).strName)
+        Dim intNumeric As Integer = gudt項目Data(intXml).intNumeric
+        Dim intZero As Integer = gudt項目Data(intXml).intZero
+        Dim intByte As Integer = gudt項目Data(intXml).intByte
         Dim iNull1 As Integer = gudt項目Data(intXml).intNull
 
         ' Comparing with Nothing is also true for an empty string. An empty numeric field becomes
         ' "0", which an item marked no-zero then rejects. An empty text field becomes " ", which
         ' counts as one byte.
         If strData = Nothing Then
-            If iNumeric1 = 0 Then
+            If intNumeric = 0 Then
                 strData = " "
             Else
                 strData = "0"
@@ -569,30 +569,30 @@ PROCESS_EXIT:
         ' The numeric check must pass before the zero and size checks, because their CDec and CLng
         ' throw on non-numeric text. Each failure writes "1" to item 90 and the item name with
         ' (N), (Z) or (B) to item 91.
-        blnRtn = FncNumeric_check(strData, iNumeric1)
+        blnRtn = FncNumeric_check(strData, intNumeric)
         If blnRtn = True Then
 
-            blnRtn = FncZero_check(strData, iZero1, iNumeric1)
+            blnRtn = FncZero_check(strData, intZero, intNumeric)
             If blnRtn = True Then
 
-                If FncByte_check(strData, iByte1, iNumeric1) = True Then
+                If FncByte_check(strData, intByte, intNumeric) = True Then
 
-                    Call FncFncCSV_Data_Set(intLine, intXml, strData)
+                    Call FncCSV_Data_Set(intLine, intXml, strData)
                 Else
-                    Call FncFncCSV_Data_Set(intLine, 90, "1")
-                    Call FncFncCSV_Data_Set(intLine, 91, Trim_ColumnName1 & "(B)")
+                    Call FncCSV_Data_Set(intLine, 90, "1")
+                    Call FncCSV_Data_Set(intLine, 91, strName & "(B)")
                     FncCSV_Data_Check_Main = False
                 End If
             Else
 
-                Call FncFncCSV_Data_Set(intLine, 90, "1")
-                Call FncFncCSV_Data_Set(intLine, 91, Trim_ColumnName1 & "(Z)")
+                Call FncCSV_Data_Set(intLine, 90, "1")
+                Call FncCSV_Data_Set(intLine, 91, strName & "(Z)")
                 FncCSV_Data_Check_Main = False
             End If
         Else
 
-            Call FncFncCSV_Data_Set(intLine, 90, "1")
-            Call FncFncCSV_Data_Set(intLine, 91, Trim_ColumnName1 & "(N)")
+            Call FncCSV_Data_Set(intLine, 90, "1")
+            Call FncCSV_Data_Set(intLine, 91, strName & "(N)")
             FncCSV_Data_Check_Main = False
         End If
 

@@ -18,11 +18,11 @@ Partial Public Class CsvImportForm
     '               intXml  = Xml List項目No
     '               strData = CSV該当データ配列項目
     '=========================================================================================
-    Private Function FncFncCSV_Data_Set(ByVal intLine As Integer, ByVal intXml As Integer, ByVal strData As String) As Boolean
+    Private Function FncCSV_Data_Set(ByVal intLine As Integer, ByVal intXml As Integer, ByVal strData As String) As Boolean
         ' Always returns True. Failures are recorded on the record through mintERR and mstrErr
         ' instead. Text that CInt, CLng or CDec cannot convert, including an empty field, throws
         ' to the caller and is not flagged here.
-        FncFncCSV_Data_Set = True
+        FncCSV_Data_Set = True
 
         Dim strName As String
         Dim intCheck As Integer

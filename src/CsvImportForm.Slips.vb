@@ -407,7 +407,7 @@ Partial Public Class CsvImportForm
     ''' value an error. The file name is the header title with full- and half-width spaces removed,
     ''' then "_", the program ID and ".PDF". For example, "A B" gives "AB_&lt;id&gt;.PDF".
     ''' </summary>
-    Private Function subPDFFile_Out() As Integer
+    Private Function FncPDFFile_Out() As Integer
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "ＰＤＦ書出し"
         gobjCommDB.mstrCSV_Write_Path = gstrIniPDF_PATH
         gobjCommDB.mstrCSV_Write_Name = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "_" & gstrPGMID & ".PDF"
@@ -415,8 +415,8 @@ Partial Public Class CsvImportForm
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"
         gobjCommDB.pfcCSV_Write_Main()
         Dim strFileName As String = gobjCommDB.mstrCSV_Write_File_Name
-        subPDFFile_Out = gobjCommDB.mintCSV_Write_Status
-        Select Case subPDFFile_Out
+        FncPDFFile_Out = gobjCommDB.mintCSV_Write_Status
+        Select Case FncPDFFile_Out
             Case 0 'キャンセル
                 With gobjCommDB
                     ' If the message lookup fails, the previous message text stays and is shown
@@ -451,7 +451,7 @@ Partial Public Class CsvImportForm
 
         End Select
 
-        Return subPDFFile_Out
+        Return FncPDFFile_Out
 
     End Function
 #End Region

@@ -119,7 +119,7 @@ Partial Public Class CsvImportForm
         CntFP.cntsubFP_Disp(1)
         Call sub画面初期化()
 
-        Call SubOK_FIle_Delete()
+        Call SubOK_File_Delete()
         mblnChk_Cancel = False
 
         Call subTANTO_Get(False)
@@ -191,7 +191,7 @@ Partial Public Class CsvImportForm
         End Select
 
     End Sub
-    Private Sub subForcus実行(intTabIndex As Integer)
+    Private Sub subFocus実行(intTabIndex As Integer)
 
 
     End Sub
@@ -231,15 +231,15 @@ Partial Public Class CsvImportForm
             Case 5
                 CntFP.mcntFPstrMsg = ""
                 CntFP.cntsubFP_Disp(5)
-                Dim fmrH0391MH_RPT As New mFrmRptPrint
+                Dim frmH0391MH_RPT As New mFrmRptPrint
                 ' gintPrintType sets the print form's mode: 1 for the F5 view, 2 for F6 printing,
                 ' 3 for the F7 PDF.
                 gintPrintType = 1
-                fmrH0391MH_RPT.ShowDialog()
-                fmrH0391MH_RPT = Nothing
+                frmH0391MH_RPT.ShowDialog()
+                frmH0391MH_RPT = Nothing
             Case 6
 
-                Dim fmrH0391MH_RPT As New mFrmRptPrint
+                Dim frmH0391MH_RPT As New mFrmRptPrint
                 gintPrintType = 2
                 With gobjCommDB
                     If .FncGET_MSG(24, 24) = True Then
@@ -249,8 +249,8 @@ Partial Public Class CsvImportForm
                 CntFP.cntsubFP_Disp(5)
                 ' Refresh paints the message before the modal dialog blocks the UI thread.
                 CntFP.Refresh()
-                fmrH0391MH_RPT.ShowDialog()
-                fmrH0391MH_RPT = Nothing
+                frmH0391MH_RPT.ShowDialog()
+                frmH0391MH_RPT = Nothing
 
                 With gobjCommDB
                     If .FncGET_MSG(25, 25) = True Then
@@ -261,7 +261,7 @@ Partial Public Class CsvImportForm
 
 
             Case 7
-                Dim fmrH0391MH_RPT As New mFrmRptPrint
+                Dim frmH0391MH_RPT As New mFrmRptPrint
                 With gobjCommDB
                     If .FncGET_MSG(28, 28) = True Then
                         CntFP.mcntFPstrMsg = .mstrMsg_1
@@ -269,12 +269,12 @@ Partial Public Class CsvImportForm
                 End With
                 CntFP.cntsubFP_Disp(5)
                 Dim lngINT As Integer
-                lngINT = subPDFFile_Out()
-                ' The PDF preview opens only when subPDFFile_Out returns 0.
+                lngINT = FncPDFFile_Out()
+                ' The PDF preview opens only when FncPDFFile_Out returns 0.
                 If lngINT = 0 Then
                     gintPrintType = 3
-                    fmrH0391MH_RPT.ShowDialog()
-                    fmrH0391MH_RPT = Nothing
+                    frmH0391MH_RPT.ShowDialog()
+                    frmH0391MH_RPT = Nothing
                 End If
             Case 8
                 Call ExportCsv()
@@ -349,72 +349,72 @@ Partial Public Class CsvImportForm
             Case 21
                 ' The editor gets only the definition fields copied below. A field added to
                 ' XmlData must also be copied here, or the editor won't see it.
-                Dim objfrmH0108MH_変更 As New FrmH0391MH_変更
-                objfrmH0108MH_変更.mXml画面定義.Xml名称 = mXml画面定義.Xml名称
-                objfrmH0108MH_変更.mXml画面定義.Xmlタイトル = mXml画面定義.Xmlタイトル
-                objfrmH0108MH_変更.mXml画面定義.Xml種別 = mXml画面定義.Xml種別
-                objfrmH0108MH_変更.mXml画面定義.Xmlヘダー = mXml画面定義.Xmlヘダー
-                objfrmH0108MH_変更.mXml画面定義.Xml処理日付 = mXml画面定義.Xml処理日付
-                objfrmH0108MH_変更.mXml画面定義.Xml店舗 = mXml画面定義.Xml店舗
-                objfrmH0108MH_変更.mXml画面定義.Xml区分 = mXml画面定義.Xml区分
-                objfrmH0108MH_変更.mXml画面定義.Xml仕入先 = mXml画面定義.Xml仕入先
-                objfrmH0108MH_変更.mXml画面定義.Xml伝票日付 = mXml画面定義.Xml伝票日付
-                objfrmH0108MH_変更.mXml画面定義.Xml伝票番号 = mXml画面定義.Xml伝票番号
-                objfrmH0108MH_変更.mXml画面定義.Xml行番号 = mXml画面定義.Xml行番号
-                objfrmH0108MH_変更.mXml画面定義.Xml担当者 = mXml画面定義.Xml担当者
-                objfrmH0108MH_変更.mXml画面定義.Xmlメーカー = mXml画面定義.Xmlメーカー
-                objfrmH0108MH_変更.mXml画面定義.Xml部門 = mXml画面定義.Xml部門
-                objfrmH0108MH_変更.mXml画面定義.Xml商品 = mXml画面定義.Xml商品
-                objfrmH0108MH_変更.mXml画面定義.Xml特売 = mXml画面定義.Xml特売
-                objfrmH0108MH_変更.mXml画面定義.Xml発注 = mXml画面定義.Xml発注
-                objfrmH0108MH_変更.mXml画面定義.Xml委託 = mXml画面定義.Xml委託
-                objfrmH0108MH_変更.mXml画面定義.Xml数量 = mXml画面定義.Xml数量
-                objfrmH0108MH_変更.mXml画面定義.Xml原価 = mXml画面定義.Xml原価
-                objfrmH0108MH_変更.mXml画面定義.Xml原価S = mXml画面定義.Xml原価S
-                objfrmH0108MH_変更.mXml画面定義.Xml原価N = mXml画面定義.Xml原価N
-                objfrmH0108MH_変更.mXml画面定義.Xml売価 = mXml画面定義.Xml売価
-                objfrmH0108MH_変更.mXml画面定義.Xml売価S = mXml画面定義.Xml売価S
-                objfrmH0108MH_変更.mXml画面定義.Xml売価N = mXml画面定義.Xml売価N
-                objfrmH0108MH_変更.mXml画面定義.Xml原価合計 = mXml画面定義.Xml原価合計
-                objfrmH0108MH_変更.mXml画面定義.Xml原価合計S = mXml画面定義.Xml原価合計S
-                objfrmH0108MH_変更.mXml画面定義.Xml原価合計N = mXml画面定義.Xml原価合計N
-                objfrmH0108MH_変更.mXml画面定義.Xml売価合計 = mXml画面定義.Xml売価合計
-                objfrmH0108MH_変更.mXml画面定義.Xml売価合計S = mXml画面定義.Xml売価合計S
-                objfrmH0108MH_変更.mXml画面定義.Xml売価合計N = mXml画面定義.Xml売価合計N
-                objfrmH0108MH_変更.mXml画面定義.Xml品番 = mXml画面定義.Xml品番
-                objfrmH0108MH_変更.mXml画面定義.Xmlカラー = mXml画面定義.Xmlカラー
-                objfrmH0108MH_変更.mXml画面定義.Xmlサイズ = mXml画面定義.Xmlサイズ
-                objfrmH0108MH_変更.mXml画面定義.Xml季節 = mXml画面定義.Xml季節
-                objfrmH0108MH_変更.mXml画面定義.Xml帳合先 = mXml画面定義.Xml帳合先
-                objfrmH0108MH_変更.mXml画面定義.Xmlカラー名称 = mXml画面定義.Xmlカラー名称
-                objfrmH0108MH_変更.mXml画面定義.Xmlサイズ名称 = mXml画面定義.Xmlサイズ名称
-                objfrmH0108MH_変更.mXml画面定義.Xml税区分 = mXml画面定義.Xml税区分
-                objfrmH0108MH_変更.mXml画面定義.Xml在庫更新 = mXml画面定義.Xml在庫更新
-                objfrmH0108MH_変更.mXml画面定義.Xmlパーセント歩積み = mXml画面定義.Xmlパーセント歩積み
-                objfrmH0108MH_変更.mXml画面定義.Xml金額歩積み = mXml画面定義.Xml金額歩積み
-                objfrmH0108MH_変更.mXml画面定義.Xml素原価 = mXml画面定義.Xml素原価
-                objfrmH0108MH_変更.mXml画面定義.Xml素原価S = mXml画面定義.Xml素原価S
-                objfrmH0108MH_変更.mXml画面定義.Xml素原価N = mXml画面定義.Xml素原価N
-                objfrmH0108MH_変更.mXml画面定義.Xml素原価合計 = mXml画面定義.Xml素原価合計
-                objfrmH0108MH_変更.mXml画面定義.Xml素原価合計S = mXml画面定義.Xml素原価合計S
-                objfrmH0108MH_変更.mXml画面定義.Xml素原価合計N = mXml画面定義.Xml素原価合計N
-                objfrmH0108MH_変更.mXml画面定義.XmlT値引 = mXml画面定義.XmlT値引
-                objfrmH0108MH_変更.mXml画面定義.XmlT送料 = mXml画面定義.XmlT送料
-                objfrmH0108MH_変更.mXml画面定義.XmlT消費税 = mXml画面定義.XmlT消費税
+                Dim objFrmH0391MH_変更 As New FrmH0391MH_変更
+                objFrmH0391MH_変更.mXml画面定義.Xml名称 = mXml画面定義.Xml名称
+                objFrmH0391MH_変更.mXml画面定義.Xmlタイトル = mXml画面定義.Xmlタイトル
+                objFrmH0391MH_変更.mXml画面定義.Xml種別 = mXml画面定義.Xml種別
+                objFrmH0391MH_変更.mXml画面定義.Xmlヘダー = mXml画面定義.Xmlヘダー
+                objFrmH0391MH_変更.mXml画面定義.Xml処理日付 = mXml画面定義.Xml処理日付
+                objFrmH0391MH_変更.mXml画面定義.Xml店舗 = mXml画面定義.Xml店舗
+                objFrmH0391MH_変更.mXml画面定義.Xml区分 = mXml画面定義.Xml区分
+                objFrmH0391MH_変更.mXml画面定義.Xml仕入先 = mXml画面定義.Xml仕入先
+                objFrmH0391MH_変更.mXml画面定義.Xml伝票日付 = mXml画面定義.Xml伝票日付
+                objFrmH0391MH_変更.mXml画面定義.Xml伝票番号 = mXml画面定義.Xml伝票番号
+                objFrmH0391MH_変更.mXml画面定義.Xml行番号 = mXml画面定義.Xml行番号
+                objFrmH0391MH_変更.mXml画面定義.Xml担当者 = mXml画面定義.Xml担当者
+                objFrmH0391MH_変更.mXml画面定義.Xmlメーカー = mXml画面定義.Xmlメーカー
+                objFrmH0391MH_変更.mXml画面定義.Xml部門 = mXml画面定義.Xml部門
+                objFrmH0391MH_変更.mXml画面定義.Xml商品 = mXml画面定義.Xml商品
+                objFrmH0391MH_変更.mXml画面定義.Xml特売 = mXml画面定義.Xml特売
+                objFrmH0391MH_変更.mXml画面定義.Xml発注 = mXml画面定義.Xml発注
+                objFrmH0391MH_変更.mXml画面定義.Xml委託 = mXml画面定義.Xml委託
+                objFrmH0391MH_変更.mXml画面定義.Xml数量 = mXml画面定義.Xml数量
+                objFrmH0391MH_変更.mXml画面定義.Xml原価 = mXml画面定義.Xml原価
+                objFrmH0391MH_変更.mXml画面定義.Xml原価S = mXml画面定義.Xml原価S
+                objFrmH0391MH_変更.mXml画面定義.Xml原価N = mXml画面定義.Xml原価N
+                objFrmH0391MH_変更.mXml画面定義.Xml売価 = mXml画面定義.Xml売価
+                objFrmH0391MH_変更.mXml画面定義.Xml売価S = mXml画面定義.Xml売価S
+                objFrmH0391MH_変更.mXml画面定義.Xml売価N = mXml画面定義.Xml売価N
+                objFrmH0391MH_変更.mXml画面定義.Xml原価合計 = mXml画面定義.Xml原価合計
+                objFrmH0391MH_変更.mXml画面定義.Xml原価合計S = mXml画面定義.Xml原価合計S
+                objFrmH0391MH_変更.mXml画面定義.Xml原価合計N = mXml画面定義.Xml原価合計N
+                objFrmH0391MH_変更.mXml画面定義.Xml売価合計 = mXml画面定義.Xml売価合計
+                objFrmH0391MH_変更.mXml画面定義.Xml売価合計S = mXml画面定義.Xml売価合計S
+                objFrmH0391MH_変更.mXml画面定義.Xml売価合計N = mXml画面定義.Xml売価合計N
+                objFrmH0391MH_変更.mXml画面定義.Xml品番 = mXml画面定義.Xml品番
+                objFrmH0391MH_変更.mXml画面定義.Xmlカラー = mXml画面定義.Xmlカラー
+                objFrmH0391MH_変更.mXml画面定義.Xmlサイズ = mXml画面定義.Xmlサイズ
+                objFrmH0391MH_変更.mXml画面定義.Xml季節 = mXml画面定義.Xml季節
+                objFrmH0391MH_変更.mXml画面定義.Xml帳合先 = mXml画面定義.Xml帳合先
+                objFrmH0391MH_変更.mXml画面定義.Xmlカラー名称 = mXml画面定義.Xmlカラー名称
+                objFrmH0391MH_変更.mXml画面定義.Xmlサイズ名称 = mXml画面定義.Xmlサイズ名称
+                objFrmH0391MH_変更.mXml画面定義.Xml税区分 = mXml画面定義.Xml税区分
+                objFrmH0391MH_変更.mXml画面定義.Xml在庫更新 = mXml画面定義.Xml在庫更新
+                objFrmH0391MH_変更.mXml画面定義.Xmlパーセント歩積み = mXml画面定義.Xmlパーセント歩積み
+                objFrmH0391MH_変更.mXml画面定義.Xml金額歩積み = mXml画面定義.Xml金額歩積み
+                objFrmH0391MH_変更.mXml画面定義.Xml素原価 = mXml画面定義.Xml素原価
+                objFrmH0391MH_変更.mXml画面定義.Xml素原価S = mXml画面定義.Xml素原価S
+                objFrmH0391MH_変更.mXml画面定義.Xml素原価N = mXml画面定義.Xml素原価N
+                objFrmH0391MH_変更.mXml画面定義.Xml素原価合計 = mXml画面定義.Xml素原価合計
+                objFrmH0391MH_変更.mXml画面定義.Xml素原価合計S = mXml画面定義.Xml素原価合計S
+                objFrmH0391MH_変更.mXml画面定義.Xml素原価合計N = mXml画面定義.Xml素原価合計N
+                objFrmH0391MH_変更.mXml画面定義.XmlT値引 = mXml画面定義.XmlT値引
+                objFrmH0391MH_変更.mXml画面定義.XmlT送料 = mXml画面定義.XmlT送料
+                objFrmH0391MH_変更.mXml画面定義.XmlT消費税 = mXml画面定義.XmlT消費税
 
-                objfrmH0108MH_変更.mXml画面定義.Xml読込ファイル = mXml画面定義.Xml読込ファイル
-                objfrmH0108MH_変更.mXml画面定義.Xml正常ファイル = mXml画面定義.Xml正常ファイル
-                objfrmH0108MH_変更.mXml画面定義.Xmlエラーファイル = mXml画面定義.Xmlエラーファイル
-                objfrmH0108MH_変更.mXml画面定義.Xml帳票ヘッダーA = mXml画面定義.Xml帳票ヘッダーA
-                objfrmH0108MH_変更.mXml画面定義.Xmlプリンター = mXml画面定義.Xmlプリンター
+                objFrmH0391MH_変更.mXml画面定義.Xml読込ファイル = mXml画面定義.Xml読込ファイル
+                objFrmH0391MH_変更.mXml画面定義.Xml正常ファイル = mXml画面定義.Xml正常ファイル
+                objFrmH0391MH_変更.mXml画面定義.Xmlエラーファイル = mXml画面定義.Xmlエラーファイル
+                objFrmH0391MH_変更.mXml画面定義.Xml帳票ヘッダーA = mXml画面定義.Xml帳票ヘッダーA
+                objFrmH0391MH_変更.mXml画面定義.Xmlプリンター = mXml画面定義.Xmlプリンター
 
-                objfrmH0108MH_変更.gblnRead_only = False
-                objfrmH0108MH_変更.ShowDialog()
+                objFrmH0391MH_変更.gblnRead_only = False
+                objFrmH0391MH_変更.ShowDialog()
                 ' The screen is reset only when the editor reports that settings were saved.
-                If objfrmH0108MH_変更.gblnSetFlag Then
+                If objFrmH0391MH_変更.gblnSetFlag Then
                     Call sub画面初期化()
                 End If
-                objfrmH0108MH_変更 = Nothing
+                objFrmH0391MH_変更 = Nothing
                 CntFP.cntsubFP_Disp(1)
         End Select
         e = 0
@@ -599,7 +599,7 @@ Partial Public Class CsvImportForm
                 .mstrCSV_Read_Path = gstrIniCSV_READ_PATH
             End If
             .mstrCSV_Read_File_Name = "*.CSV"
-            .mstrCSV_Raed_Name = "*.CSV"
+            .mstrCSV_Read_Name = "*.CSV"
 
             ' This second assignment replaces the title set above, giving title + "_" + program ID
             ' + ".csv".

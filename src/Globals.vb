@@ -74,7 +74,7 @@ Public Module Globals
     End Structure
 
     Public Structure udtCommandData
-        Dim mstrConnand As String
+        Dim mstrCommand As String
     End Structure
 
     '読込データ（１行分）
@@ -290,7 +290,7 @@ Public Module Globals
     ''' <summary>
     ''' 正常ファイル（名前_yyyyMMdd.csv）のうち、定義の正常ファイル行の Flag 日数より古いものを削除する。
     ''' </summary>
-    Public Sub SubOK_FIle_Delete()
+    Public Sub SubOK_File_Delete()
         Dim intDays As Integer = gudt項目Data(202).intFlag
         If intDays <= 0 Then intDays = 30
         Dim strDir As String = gudt項目Data(202).strDummy

@@ -60,7 +60,7 @@ Namespace clsCommDB
         Public mstrCSV_Read_Title As String
         Public mstrCSV_Read_Path As String
         Public mstrCSV_Read_File_Name As String
-        Public mstrCSV_Raed_Name As String
+        Public mstrCSV_Read_Name As String
         Public mintCSV_Read_Status As Integer
 
         'CSV書出しダイアログ
@@ -153,7 +153,7 @@ Namespace clsCommDB
                     dlgOpen.InitialDirectory = mstrCSV_Read_Path
                     dlgOpen.FileName = mstrCSV_Read_File_Name
                     ' 大文字・小文字を区別するファイルシステムでも両方を一覧する。
-                    dlgOpen.Filter = "CSVファイル(" & mstrCSV_Raed_Name & ")|" & mstrCSV_Raed_Name & ";" & LCase(mstrCSV_Raed_Name) & "|すべてのファイル(*.*)|*.*"
+                    dlgOpen.Filter = "CSVファイル(" & mstrCSV_Read_Name & ")|" & mstrCSV_Read_Name & ";" & LCase(mstrCSV_Read_Name) & "|すべてのファイル(*.*)|*.*"
                     If dlgOpen.ShowDialog() <> DialogResult.OK Then
                         mintCSV_Read_Status = 1
                     ElseIf Not File.Exists(dlgOpen.FileName) Then
