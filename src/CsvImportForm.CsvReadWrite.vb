@@ -95,11 +95,9 @@ Partial Public Class CsvImportForm
         Dim blnRtn As Boolean
         Dim strCSVData As String
         Dim objCommDB As clsCommDB.mclsCommDB
-        Dim i As Integer
 
         strCSVData = ""
         With gudt帳票ヘッダー項目Data(0)
-            i = 0
             strCSVData = strCSVData + .mstrHeaderNm1 & ","
             strCSVData = strCSVData + .mstrHeaderNm2 & ","
             strCSVData = strCSVData + .mstrHeaderNm3 & ","
@@ -130,7 +128,6 @@ Partial Public Class CsvImportForm
         Dim i As Integer
         Dim blnRtn As Boolean
 
-        i = 0
         fncCSV_Write_Item = True
         CntFP.mcntFPintPbar(0) = UBound(gudtSITZM)
         CntFP.mcntFPintPbar(1) = 0
@@ -552,7 +549,6 @@ PROCESS_EXIT:
         Dim intNumeric As Integer = gudt項目Data(intXml).intNumeric
         Dim intZero As Integer = gudt項目Data(intXml).intZero
         Dim intByte As Integer = gudt項目Data(intXml).intByte
-        Dim iNull1 As Integer = gudt項目Data(intXml).intNull
 
         ' Comparing with Nothing is also true for an empty string. An empty numeric field becomes
         ' "0", which an item marked no-zero then rejects. An empty text field becomes " ", which

@@ -6,7 +6,6 @@ Partial Public Class CsvImportForm
 #End Region
 
     Private Sub mFrmH0391MH_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-		Dim lngLockDate As Integer
 		Dim dtmLockDate As DateTime
 		Dim dtmLockDateStart As DateTime
 		Dim dtmLockDateEnd As DateTime
@@ -128,10 +127,9 @@ Partial Public Class CsvImportForm
                 'システムロック日
                 gintLockDate = .mudtSYSTM(0).mintSIRLOCK
 
-                lngLockDate = gintLockDate
                 ' The lock value must be an eight-digit yyyyMMdd number; a shorter value makes
                 ' Substring throw and the form fails to load.
-                dtmLockDate = DateTime.Parse(CStr(lngLockDate).Substring(0, 4) & "/" & CStr(lngLockDate).Substring(4, 2) & "/" & CStr(lngLockDate).Substring(6, 2))
+                dtmLockDate = DateTime.Parse(CStr(gintLockDate).Substring(0, 4) & "/" & CStr(gintLockDate).Substring(4, 2) & "/" & CStr(gintLockDate).Substring(6, 2))
                 ' Taking the day after the lock date picks the period. A lock on the 15th gives
                 ' the first of that same month; a lock on the last day of a month rolls over to
                 ' the first of the next month.
@@ -148,8 +146,6 @@ Partial Public Class CsvImportForm
                 ' A stored 0 means unset and is treated as 100 lines.
                 If gintSIDENGYO = 0 Then
                     gintSIDENGYO = 100
-                Else
-                    gintSIDENGYO = gintSIDENGYO
                 End If
             End If
         End With

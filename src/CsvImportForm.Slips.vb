@@ -206,13 +206,9 @@ Partial Public Class CsvImportForm
     Private Function FncSITZ_Write() As Boolean
         Dim blnResult As Boolean = True
         Dim intWriteMax As Integer
-        Dim strMsg As String
 
         ' This is the upper bound of gudtM, passed on as the last row index.
         intWriteMax = gudtM.Length - 1
-        strMsg = ""
-
-        ReDim gobjSITZ.mudtM(gudtM.Length)
 
         gobjSITZ.mudtM = gudtM
         gobjSITZ.mintM_udt_Max = intWriteMax
@@ -234,12 +230,6 @@ Partial Public Class CsvImportForm
 
         ' The insert result is returned unchanged. False means the slip was not written.
         blnResult = gobjSITZ.FncSITZ_Insert_Syori()
-
-        strMsg = "処理日:" & Format(gudtKEY.intS_DATE, "0000/00/00") & ","
-        strMsg = strMsg & "店舗:" & Format(gudtKEY.intTENPO, "#0") & ","
-        strMsg = strMsg & "区分:" & Format(gudtKEY.intKUBN, "#0") & ","
-        strMsg = strMsg & "仕入先:" & Format(gudtKEY.intSIIRE, "#0") & ","
-        strMsg = strMsg & "伝票番号:" & Format(gudtKEY.intDENP, "#0") & ","
 
         Return blnResult
 
@@ -414,7 +404,6 @@ Partial Public Class CsvImportForm
         gobjCommDB.mstrCSV_Write_Filter = "PDFファイル(*.pdf)|*.PDF"
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"
         gobjCommDB.pfcCSV_Write_Main()
-        Dim strFileName As String = gobjCommDB.mstrCSV_Write_File_Name
         FncPDFFile_Out = gobjCommDB.mintCSV_Write_Status
         Select Case FncPDFFile_Out
             Case 0 'キャンセル

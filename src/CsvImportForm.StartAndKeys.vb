@@ -268,10 +268,8 @@ Partial Public Class CsvImportForm
                     End If
                 End With
                 CntFP.cntsubFP_Disp(5)
-                Dim lngINT As Integer
-                lngINT = FncPDFFile_Out()
                 ' The PDF preview opens only when FncPDFFile_Out returns 0.
-                If lngINT = 0 Then
+                If FncPDFFile_Out() = 0 Then
                     gintPrintType = 3
                     frmH0391MH_RPT.ShowDialog()
                     frmH0391MH_RPT = Nothing
@@ -417,7 +415,6 @@ Partial Public Class CsvImportForm
                 objFrmH0391MH_変更 = Nothing
                 CntFP.cntsubFP_Disp(1)
         End Select
-        e = 0
 
     End Sub
     Private Sub sub処理区分画面設定()
@@ -500,7 +497,6 @@ Partial Public Class CsvImportForm
     ''' until subTANTO_OK runs.
     ''' </summary>
     Private Sub subTANTO_Get(blnCheck As Boolean)
-        Dim intPassWord As Boolean
         Dim lngCode As Long
 
         mblnERR_On = True
@@ -508,8 +504,7 @@ Partial Public Class CsvImportForm
             lngCode = CntHP.mcntHP_NAME(8)
             gobjTanto.mintKAISYA = gintIni会社
             gobjTanto.mlngCD = lngCode
-            intPassWord = gobjTanto.fncTANTO_Check()
-            If intPassWord = True Then
+            If gobjTanto.fncTANTO_Check() = True Then
 
                 If blnCheck = False Then
                     Call subTANTO_OK(lngCode)
