@@ -42,7 +42,7 @@ Partial Public Class CsvImportForm
 
             '項目別処理
             Select Case intXml
-                Case 2      '2:売上日付
+                Case 2      '2:処理日付
                     .mintSDATE = CInt(Trim(strData))
                     If intCheck = 1 Then
                         If FncDate_check(.mintSDATE) = False Then
@@ -60,7 +60,7 @@ Partial Public Class CsvImportForm
                     If gudt項目Data(8).intFlag = 0 Then
                         .mintDDATE = .mintSDATE     'デフォルト設定
                     End If
-                Case 3      '3:売上店舗
+                Case 3      '3:店舗
                     .mintTENPO = CInt(Trim(strData))
                     If intCheck = 1 Then
                         If FncTenpo_Check(.mintTENPO) = False Then
@@ -95,7 +95,7 @@ Partial Public Class CsvImportForm
                         End If
                     End If
 
-                Case 9      '9:伝票店舗
+                Case 9      '9:伝票番号
                     .mintDENP = CInt(Trim(strData))
                 Case 10     '10:行
                     .mintGYO = CInt(Trim(strData))
@@ -163,7 +163,7 @@ Partial Public Class CsvImportForm
                         .mintERR = gintERRType
                         .mstrErr = .mstrErr & "," & strName & "(C)"
                     End If
-                Case 17      '17:跡方
+                Case 17      '17:発注
                     '0 OR 1 OR 2のみ
                     .mintHAHOU = CInt(Trim(strData))
                     If .mintHAHOU = 0 Or .mintHAHOU = 1 Or .mintHAHOU = 2 Then
@@ -172,7 +172,7 @@ Partial Public Class CsvImportForm
                         .mintERR = gintERRType
                         .mstrErr = .mstrErr & "," & strName & "(C)"
                     End If
-                Case 18      '18:板割
+                Case 18      '18:委託
                     '0 OR 1
                     .mintITAK = CInt(Trim(strData))
                     If .mintITAK = 0 Or .mintITAK = 1 Then
@@ -183,19 +183,19 @@ Partial Public Class CsvImportForm
                     End If
                 Case 20      '20:個数
                     .mdecKOSU = CDec(Trim(strData))
-                Case 21      '21:店入率
+                Case 21      '21:原価税抜
                     .mdecDKIN = CDec(Trim(strData))
-                Case 22      '22:S店入率
+                Case 22      '22:原価税込
                     .mdecDKINS = CDec(Trim(strData))
-                Case 23      '23:N店入率
+                Case 23      '23:原価入力
                     .mdecDKINN = CDec(Trim(strData))
-                Case 24      '24:単価
+                Case 24      '24:売価税抜
                     .mdecUKIN = CDec(Trim(strData))
-                Case 25      '25:S単価
+                Case 25      '25:売価税込
                     .mdecUKINS = CDec(Trim(strData))
-                Case 26      '26:N単価
+                Case 26      '26:売価入力
                     .mdecUKINN = CDec(Trim(strData))
-                Case 27      '27:店入金額
+                Case 27      '27:原価合計税抜
                     .mdecDKEI = CDec(Trim(strData))
                     If intCheck = 1 Then
                         ' The check is exact Decimal equality with no rounding tolerance. Quantity
@@ -207,46 +207,46 @@ Partial Public Class CsvImportForm
                             .mstrErr = .mstrErr & "," & strName & "(C)"
                         End If
                     End If
-                Case 28      '28:S店入金額
+                Case 28      '28:原価合計税込
                     .mdecDKEIS = CDec(Trim(strData))
                     If intCheck = 1 Then
-                        ' Same exact test, against the S unit rate.
+                        ' Same exact test, against the cost price with tax.
                         If (.mdecKOSU * .mdecDKINS) <> .mdecDKEIS Then
                             .mintERR = gintERRType
                             .mstrErr = .mstrErr & "," & strName & "(C)"
                         End If
                     End If
-                Case 29      '29:N店入金額
+                Case 29      '29:原価合計入力
                     .mdecDKEIN = CDec(Trim(strData))
                     If intCheck = 1 Then
-                        ' Same exact test, against the N unit rate.
+                        ' Same exact test, against the entered cost price.
                         If (.mdecKOSU * .mdecDKINN) <> .mdecDKEIN Then
                             .mintERR = gintERRType
                             .mstrErr = .mstrErr & "," & strName & "(C)"
                         End If
                     End If
-                Case 30      '30:売上金額
+                Case 30      '30:売価合計税抜
                     .mdecUKEI = CDec(Trim(strData))
                     If intCheck = 1 Then
-                        ' Same exact test, against the sales unit price.
+                        ' Same exact test, against the selling price.
                         If (.mdecKOSU * .mdecUKIN) <> .mdecUKEI Then
                             .mintERR = gintERRType
                             .mstrErr = .mstrErr & "," & strName & "(C)"
                         End If
                     End If
-                Case 31      '31:S売上金額
+                Case 31      '31:売価合計税込
                     .mdecUKEIS = CDec(Trim(strData))
                     If intCheck = 1 Then
-                        ' Same exact test, against the S sales unit price.
+                        ' Same exact test, against the selling price with tax.
                         If (.mdecKOSU * .mdecUKINS) <> .mdecUKEIS Then
                             .mintERR = gintERRType
                             .mstrErr = .mstrErr & "," & strName & "(C)"
                         End If
                     End If
-                Case 32      '32:N売上金額
+                Case 32      '32:売価合計入力
                     .mdecUKEIN = CDec(Trim(strData))
                     If intCheck = 1 Then
-                        ' Same exact test, against the N sales unit price.
+                        ' Same exact test, against the entered selling price.
                         If (.mdecKOSU * .mdecUKINN) <> .mdecUKEIN Then
                             .mintERR = gintERRType
                             .mstrErr = .mstrErr & "," & strName & "(C)"
@@ -271,7 +271,7 @@ Partial Public Class CsvImportForm
                             .mstrErr = .mstrErr & "," & strName & "(" & CStr(.mintSIZENO) & ")"
                         End If
                     End If
-                Case 44      '44規格
+                Case 44      '44:季節
                     .mintKISETU = CInt(Trim(strData))
                     If intCheck = 1 Then
                         If FncSName_Check(3, .mintKISETU) = False Then
@@ -279,19 +279,19 @@ Partial Public Class CsvImportForm
                             .mstrErr = .mstrErr & "," & strName & "(" & CStr(.mintKISETU) & ")"
                         End If
                     End If
-                Case 54      '54:元帳仕先
+                Case 54      '54:帳合先
                     .mintTYOUAI = CInt(Trim(strData))
                     If intCheck = 1 Then
-                        ' The ledger supplier is checked with the same lookup as the supplier code
+                        ' The account supplier is checked with the same lookup as the supplier code
                         ' in Case 6.
                         If FncSiire_Check(.mintTYOUAI) = False Then
                             .mintERR = gintERRType
                             .mstrErr = .mstrErr & "," & strName & "(" & CStr(.mintTYOUAI) & ")"
                         End If
                     End If
-                Case 55      '55:色コード
+                Case 55      '55:カラー名称
                     .mstrCOLOR = Trim(strData)
-                Case 56      '56:サイズ
+                Case 56      '56:サイズ名称
                     .mstrSSIZE = Trim(strData)
                 Case 57      '57:課税区分
                     .mintTAXKUBN = CInt(Trim(strData))
@@ -302,7 +302,7 @@ Partial Public Class CsvImportForm
                         .mintERR = gintERRType
                         .mstrErr = .mstrErr & "," & strName & "(C)"
                     End If
-                Case 58      '58:転嫁方法
+                Case 58      '58:在庫更新
                     '0 OR 1のみ
                     .mintZKOUSIN = CInt(Trim(strData))
                     If .mintZKOUSIN = 0 Or .mintZKOUSIN = 1 Then
@@ -317,21 +317,21 @@ Partial Public Class CsvImportForm
                     .mdecSORYO = CDec(Trim(strData))
                 Case 61      '61:内税額
                     .mdecTAXKIN = CDec(Trim(strData))
-                Case 62      '62:部内消化_%
+                Case 62      '62:％歩積み
                     .mdecBUDUMI_P = CDec(Trim(strData))
-                Case 63      '63:部内消化_額
+                Case 63      '63:金額歩積み
                     .mdecBUDUMI_KIN = CDec(Trim(strData))
-                Case 64      '64:S店入
+                Case 64      '64:素原価税抜
                     .mdecSDKIN = CDec(Trim(strData))
-                Case 65      '65:S店入(S)
+                Case 65      '65:素原価税込
                     .mdecSDKINS = CDec(Trim(strData))
-                Case 66      '66:S店入(N)
+                Case 66      '66:素原価入力
                     .mdecSDKINN = CDec(Trim(strData))
-                Case 67      '67:S店入額
+                Case 67      '67:素原価合計税抜
                     .mdecSDKEI = CDec(Trim(strData))
-                Case 68      '68:S店入額(S)
+                Case 68      '68:素原価合計税込
                     .mdecSDKEIS = CDec(Trim(strData))
-                Case 69      '69:S店入額(N)
+                Case 69      '69:素原価合計入力
                     .mdecSDKEIN = CDec(Trim(strData))
 
                 Case 90      'エラーフラグ

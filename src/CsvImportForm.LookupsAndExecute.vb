@@ -204,7 +204,7 @@ Partial Public Class CsvImportForm
         objSiire.mudtSIIRE(0).mintKAISYA = gintIni会社
         objSiire.mudtSIIRE(0).mintCD = intSiire
         If objSiire.fnc仕入先_get Then
-            ' The closing setting comes from the supplier master only when item 54's flag is 0.
+            ' The account supplier comes from the supplier master only when item 54's flag is 0.
             If gudt項目Data(54).intFlag = 0 Then
                 gudtSITZM(intline).mintTYOUAI = objSiire.mudtSIIRE(0).mintCYOUAI
             End If

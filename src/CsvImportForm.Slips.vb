@@ -393,9 +393,9 @@ Partial Public Class CsvImportForm
     End Sub
 #Region "PDF出力処理"
     ''' <summary>
-    ''' Returns the write status: 0 cancelled, 1 written, 2 a file of that name exists, any other
-    ''' value an error. The file name is the header title with full- and half-width spaces removed,
-    ''' then "_", the program ID and ".PDF". For example, "A B" gives "AB_&lt;id&gt;.PDF".
+    ''' Returns the save dialog's status: 0 a file was chosen, 1 cancelled, 2 a file that cannot be
+    ''' used, any other value an error. The file name is the header title with full- and half-width
+    ''' spaces removed, then "_", the program ID and ".PDF". For example, "A B" gives "AB_&lt;id&gt;.PDF".
     ''' </summary>
     Private Function FncPDFFile_Out() As Integer
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "ＰＤＦ書出し"
@@ -406,7 +406,7 @@ Partial Public Class CsvImportForm
         gobjCommDB.pfcCSV_Write_Main()
         FncPDFFile_Out = gobjCommDB.mintCSV_Write_Status
         Select Case FncPDFFile_Out
-            Case 0 'キャンセル
+            Case 0 'ファイル選択
                 With gobjCommDB
                     ' If the message lookup fails, the previous message text stays and is shown
                     ' again.
@@ -415,14 +415,14 @@ Partial Public Class CsvImportForm
                     End If
                 End With
                 CntFP.cntsubFP_Disp(5)
-            Case 1 'ＯＫ
+            Case 1 'キャンセル
                 With gobjCommDB
                     If .FncGET_MSG(21, 21) = True Then
                         CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                     CntFP.cntsubFP_Disp(5)
                 End With
-            Case 2 '同一ファイルがあります。
+            Case 2 '使用できないファイル
                 With gobjCommDB
                     If .FncGET_MSG(22, 22) = True Then
                         CntFP.mcntFPstrMsg = .mstrMsg_1
