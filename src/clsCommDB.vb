@@ -209,7 +209,7 @@ Namespace clsCommDB
             End Try
         End Function
 
-        ''' <summary>SELECT を実行し、結果を dtbData（省略時は新しい表）に入れて返す。値は @p0, @p1… で渡す。</summary>
+        ''' <summary>SELECT を実行し、結果を新しい表で返す。値は @p0, @p1… で渡す。</summary>
         Friend Shared Function fncSelect(ByVal cnn As NpgsqlConnection, ByVal strSQL As String, ByVal ParamArray objParam() As Object) As DataTable
             Return fncFill(New DataTable, cnn, strSQL, objParam)
         End Function

@@ -68,7 +68,7 @@ Public Class mFrmRptPrint
 
     ''' <summary>gudtSITZM(1..) のうち mintERR &lt;&gt; 0 の行を、F8 の CSV と同じ項目で表にする。</summary>
     Private Function fncエラーData作成() As DataTable
-        Dim dtbData As New DataTable("H0391MH")
+        Dim dtbData As New DataTable(gstrPGMID)
         Dim i As Integer
 
         With dtbData.Columns
