@@ -132,7 +132,7 @@ Partial Public Class CsvImportForm
                     If .mlngJAN > 0 Then
                         ' gobjJan and gobjSyohn are shared objects. Their inputs are overwritten
                         ' before every call, so nothing from the previous record carries over.
-                        gobjJan.mlngInJAN = CLng(.mlngJAN)
+                        gobjJan.mlngInJAN = .mlngJAN
                         ' A check-digit failure is flagged whatever intCheck is. A failed product
                         ' lookup below is flagged only when intCheck is 1.
                         If gobjJan.fncＪＡＮ_Chk() = False Then
